@@ -141,7 +141,7 @@ Public Module main
                     ' line is skipped, the whole text is kept.
                     If stanza.IndexOf("(Chorus)") = -1 Then
                         If stanza.Trim <> "" Then
-                            songText = Trim(stanza)
+                            songText = stanza.Trim
                             Exit For
                         End If
                     End If
