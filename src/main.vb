@@ -65,7 +65,7 @@ Public Module main
                 AccessDataAdapter.Fill(SongsDataTable)
 
 
-                If Not IsNothing(SongsDataTable) Then
+                If SongsDataTable.Rows.Count > 0 Then
                     Console.WriteLine("Detected " & SongsDataTable.Rows.Count & " records.")
                     Console.WriteLine("Attempting to migrate these records into database engine ...")
                     For Each row As DataRow In SongsDataTable.Rows
@@ -78,10 +78,10 @@ Public Module main
                         ' Access table's column order. Column 0 is not copied.
                         SQLLiteCmd.Parameters.AddWithValue("@songNumber", row(1))
                         SQLLiteCmd.Parameters.AddWithValue("@songTitle", row(2))
-                        SQLLiteCmd.Parameters.AddWithValue("@songText", ConvertChorusMarkings(row(3)))
+                        SQLLiteCmd.Parameters.AddWithValue("@songText", ConvertChorusMarkings(row(3).ToString))
                         ' This gets the unconverted text so that "(Chorus)" lines can still be
                         ' recognised and skipped.
-                        SQLLiteCmd.Parameters.AddWithValue("@FirstLine", GetFirstLine(row(3)))
+                        SQLLiteCmd.Parameters.AddWithValue("@FirstLine", GetFirstLine(row(3).ToString))
                         SQLLiteCmd.ExecuteNonQuery()
                         ' Returning to column 0 overwrites the previous percentage on the same
                         ' line. Example: record 3 of 12 prints 25%.
@@ -186,7 +186,7 @@ Public Module main
             End While
             Return convertedText
         Catch ex As Exception
-            Return -1
+            Return songText
         End Try
 
     End Function
@@ -205,8 +205,8 @@ Public Module main
 
     ''' <summary>
     ''' Returns the index of the CRLF that ends the stanza. That CRLF is followed by another CRLF,
-    ''' or by spaces and then a CR. Returns source.Length if no CRLF follows start or the text ends
-    ''' in CRLF, and -1 on any exception.
+    ''' or by spaces and then a CR (read with Mid, which is 1-based and gives "" past the end). Returns
+    ''' source.Length if no such CRLF follows start or the text ends in CRLF, and -1 on any exception.
     ''' </summary>
     Function getEndOfStanza(ByVal start As Integer, ByVal source As String) As Integer
         Try
@@ -218,14 +218,14 @@ Public Module main
                     carraigeReturnPosition = source.IndexOf(vbCrLf, start)
                     If source.IndexOf(vbCrLf, start) <> -1 Then
                         If (carraigeReturnPosition + 2 <> source.Length) Then
-                            If source.Substring(carraigeReturnPosition + 2, 2) = vbCrLf Then
+                            If Mid(source, carraigeReturnPosition + 3, 2) = vbCrLf Then
                                 Exit Do
                             ElseIf source.Substring(carraigeReturnPosition + 2, 1) = " " Then
                                 count = 2
-                                Do While source.Substring(carraigeReturnPosition + count, 1) = " "
+                                Do While Mid(source, carraigeReturnPosition + count + 1, 1) = " "
                                     count = count + 1
                                 Loop
-                                If source.Substring(carraigeReturnPosition + count, 1) = vbCr Then
+                                If Mid(source, carraigeReturnPosition + count + 1, 1) = vbCr Then
                                     Exit Do
                                 Else
                                     ' start moves one character at a time until IndexOf finds the

@@ -7,13 +7,18 @@ Public Class RuleTests
     <InlineData("(Chorus)" & vbCrLf & "Sing" & vbCrLf & "   " & vbCrLf & "Verse",
                 "[chorus:Sing]" & vbCrLf & "   " & vbCrLf & "Verse")>
     <InlineData("No chorus here", "No chorus here")>
+    <InlineData("(Chorus)" & vbCrLf & "Sing" & vbCrLf & "X", "[chorus:Sing" & vbCrLf & "X]")>
+    <InlineData("Verse" & vbCrLf & "(Chorus)", "Verse" & vbCrLf & "(Chorus)")>
     Public Sub ConvertChorusMarkingsMarksEachChorusStanza(ByVal text As String, ByVal expected As String)
         Assert.Equal(expected, ConvertChorusMarkings(text))
     End Sub
 
-    <Fact>
-    Public Sub GetEndOfStanzaGivesTheLengthWhenNoLineEndFollows()
-        Assert.Equal(5, getEndOfStanza(0, "Amen."))
+    <Theory>
+    <InlineData("Amen.")>
+    <InlineData("(Chorus)" & vbCrLf & "Sing" & vbCrLf & "X")>
+    <InlineData("(Chorus)" & vbCrLf & "Sing" & vbCrLf & "   ")>
+    Public Sub GetEndOfStanzaGivesTheLengthWhenNoStanzaEndFollows(ByVal text As String)
+        Assert.Equal(text.Length, getEndOfStanza(0, text))
     End Sub
 
     <Fact>
