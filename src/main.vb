@@ -10,9 +10,7 @@ Public Module main
         Dim SQLLiteCmd As New SQLiteCommand
         Dim AccessConnection As OleDbConnection
         Dim AccessDataAdapter As New OleDbDataAdapter
-        Dim SQLLiteDataAdapter As New SQLiteDataAdapter
         Dim SongsDataTable As New DataTable
-        Dim MigratedSongsDataTable As New DataTable
 
         Dim i As Integer = 1
 
@@ -163,13 +161,8 @@ Public Module main
 
 
         Try
-            Dim AccessCmd As New OleDbCommand
-            Dim AccessDataAdapter As New OleDbDataAdapter
-            Dim SongsDataTable As New DataTable
-
             Dim startChorus As Integer
             Dim endChorus As Integer
-            Dim RecordProgress As Integer = 0
             Dim convertedText As String = songText
 
             'while loop to replace markings 
