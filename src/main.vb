@@ -132,9 +132,9 @@ Public Module main
     Function GetFirstLine(ByRef songText As String) As String
         Try
             '1. if the line is a chorus - skip it  - then find first line from text
-            If songText.IndexOf(ChrW(10)) > 0 Then
+            If songText.IndexOf(ControlChars.Lf) > 0 Then
                 'cycle through the text for stanzas 
-                For Each stanza As String In songText.Split(ChrW(10)) 'split on new line character
+                For Each stanza As String In songText.Split(ControlChars.Lf) 'split on new line character
                     ' Lines holding the chorus marker or only whitespace are skipped. If every
                     ' line is skipped, the whole text is kept.
                     If stanza.IndexOf("(Chorus)") = -1 Then
