@@ -6,9 +6,6 @@ Namespace Global.System.Data.OleDb
     Public Class OleDbConnection
         Friend ReadOnly OdbcConnection As New Odbc.OdbcConnection
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal connectionString As String)
             Dim jet As New Common.DbConnectionStringBuilder With {.ConnectionString = connectionString}
             OdbcConnection.ConnectionString = "Driver=MDBTools;DBQ=" & jet("Data Source") & ";"
